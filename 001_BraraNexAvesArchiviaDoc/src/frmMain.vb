@@ -66,7 +66,7 @@ Public Class frmMain
             If InStr(argomenti, ".AVE") <> 0 Then
                 indiceAVE = argomenti.IndexOf(".AVE")
             Else
-                indiceAVE = argomenti.IndexOf(".tmp")
+                indiceAVE = argomenti.IndexOf(".TMP")
             End If
             If argomenti.IndexOf("@LOCALE") > 0 Then
                 'LOCALE
@@ -114,7 +114,7 @@ Public Class frmMain
                 Using sr As System.IO.StreamReader = My.Computer.FileSystem.OpenTextFileReader(nomeFile)
                     While Not sr.EndOfStream
                         linea = sr.ReadLine()
-                        Select Case linea.Substring(0, 6)
+                        Select Case Mid(linea, 1, 6)
                             Case "@PERC="
                                 nomeDirDest = linea.Substring(6)
                                 If Not nomeDirDest.EndsWith("\") Then nomeDirDest = nomeDirDest & "\"
