@@ -19,14 +19,13 @@ Public Class ArchiviaDocTests
         End Using
     End Sub
 
-    ' What `unzip -P` reads from the archive's one entry.
+    ' What `unzip -P` reads from the archive's one entry; Nothing when unzip refuses the password.
     Private Shared Function Unzip(ByVal zipPath As String, ByVal password As String) As String
         Dim info As New ProcessStartInfo("unzip", "-p -P """ & password & """ """ & zipPath & """") With {.UseShellExecute = False, .RedirectStandardOutput = True}
         Using unzipProcess As Process = Process.Start(info)
             Dim text As String = unzipProcess.StandardOutput.ReadToEnd()
             unzipProcess.WaitForExit()
-            Assert.Equal(0, unzipProcess.ExitCode)
-            Return text
+            Return If(unzipProcess.ExitCode = 0, text, Nothing)
         End Using
     End Function
 
@@ -38,6 +37,7 @@ Public Class ArchiviaDocTests
         RunProgram(dir, "CFG.AVE PAROLA")
         ' passwordKEY("DOC001"): D+34, O+15, C-4, 0-4, 0+15, 1+34
         Assert.Equal("documento", Unzip(Path.Combine(dir, "out", "2026", "DOC001.zip"), "f^?,?S"))
+        Assert.Null(Unzip(Path.Combine(dir, "out", "2026", "DOC001.zip"), "PAROLA"))
         Assert.True(File.Exists(Path.Combine(dir, "doc.txt")))
     End Sub
 
