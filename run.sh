@@ -4,9 +4,9 @@
 set -e
 root="$(cd "$(dirname "$0")" && pwd)"
 
-if ! dpkg -s mono-complete xvfb unzip gcc >/dev/null 2>&1; then
+if ! dpkg -s mono-complete xvfb unzip gcc xdotool >/dev/null 2>&1; then
     apt-get update -qq
-    DEBIAN_FRONTEND=noninteractive apt-get install -y -qq mono-complete xvfb unzip gcc >/dev/null
+    DEBIAN_FRONTEND=noninteractive apt-get install -y -qq mono-complete xvfb unzip gcc xdotool >/dev/null
 fi
 
 # Mono lacks Kernel32's performance counter: stubs/kernel32.c stands in for it.

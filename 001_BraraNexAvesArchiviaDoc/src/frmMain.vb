@@ -206,7 +206,7 @@ Public Class frmMain
                                 If IO.File.Exists(DG_GetTempPath() & nomeFile & ".BMP") Then
                                     IO.File.Delete(DG_GetTempPath() & nomeFile & ".BMP")
                                 End If
-                                igm.Save(DG_GetTempPath() + nomeFile + ".BMP")
+                                igm.Save(DG_GetTempPath() + nomeFile + ".BMP", System.Drawing.Imaging.ImageFormat.Bmp)
                                 flagImmagine = 1
                                 destFile = DG_GetTempPath() + nomeFile + ".BMP"
                                 Exit For
@@ -238,6 +238,7 @@ Public Class frmMain
                     Catch ex As Exception
                         Log.Append(900, 0, "frmMain.vb", "frmMain_Load()", 0, "", "Errore compressione file: '" & destFile & "' -> '" & destFileZip & "' - " & ex.Message)
                         MessageBox.Show("Errore compressione file:" & Environment.NewLine & destFile & Environment.NewLine & "in" & Environment.NewLine & destFileZip & Environment.NewLine & Environment.NewLine & ex.Message, m_titoloFinestre, MessageBoxButtons.OK, MessageBoxIcon.Information)
+                        End
                     End Try
 
                     linea = "Documento archiviato:" & Chr(13) & Chr(10)
@@ -307,6 +308,7 @@ Public Class frmMain
             End If
 
         End While
+        stream.Close()
 
 
         If m_soloCopia = "" Then
@@ -400,7 +402,8 @@ Public Class frmMain
             MessageBox.Show("Errore " & ex.ToString & vbCrLf & "Impossibile importare i dati.", m_titoloFinestre, MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             If Xl IsNot Nothing Then
-                Xl.ActiveWorkbook.Close(False)
+                If Xl.ActiveWorkbook IsNot Nothing Then Xl.ActiveWorkbook.Close(False)
+                Xl.Quit()
             End If
             Xl = Nothing
         End Try

@@ -7,15 +7,18 @@ Public Class ArchiviaDocTests
         Return dir
     End Function
 
-    ' Runs the built program under Mono, as a user does, and waits for it to end.
-    Private Shared Sub RunProgram(ByVal workDir As String, ByVal arguments As String)
+    ' Runs the built program under Mono, as a user does, and waits for it to end. With answerMessages
+    ' each message box is answered with Enter (xdotool): it opens at the screen's centre, under the pointer.
+    Private Shared Sub RunProgram(ByVal workDir As String, ByVal arguments As String, Optional ByVal answerMessages As Boolean = False)
         Dim exe As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "BraraNexAvesArchiviaDoc.exe")
         Dim info As New ProcessStartInfo("mono", """" & exe & """ " & arguments) With {.WorkingDirectory = workDir, .UseShellExecute = False}
         Using program As Process = Process.Start(info)
-            If Not program.WaitForExit(60000) Then
-                program.Kill()
-                Assert.Fail("the program did not end (a message box waits?)")
-            End If
+            For second As Integer = 1 To 60
+                If program.WaitForExit(1000) Then Return
+                If answerMessages Then Process.Start("xdotool", "key Return").WaitForExit()
+            Next
+            program.Kill()
+            Assert.Fail("the program did not end (a message box waits?)")
         End Using
     End Sub
 
@@ -47,6 +50,16 @@ Public Class ArchiviaDocTests
         File.WriteAllText(Path.Combine(dir, "nota.tmp"), "@PERC=" & dir & "/out" & vbLf & "@AUTO=" & vbLf & "@TESTO" & vbLf & "prima riga" & vbLf & vbLf & "ab" & vbLf)
         RunProgram(dir, "nota.tmp segreto")
         Assert.Equal("prima riga" & vbLf & vbLf & "ab" & vbLf, Unzip(Path.Combine(dir, "out", "NOTA.zip"), "SEGRETO").TrimStart(ChrW(&HFEFF)))
+    End Sub
+
+    <Fact>
+    Public Sub TextThatCannotBeZipped_IsKept_AndNotReportedArchived()
+        Dim dir As String = NewFolder()
+        Directory.CreateDirectory(Path.Combine(dir, "out", "NOTA.zip"))
+        File.WriteAllText(Path.Combine(dir, "nota.ave"), "@PERC=" & dir & "/out" & vbLf & "@TESTO" & vbLf & "riga" & vbLf)
+        ' Enter closes the error box, and would close a box that then said the text was archived.
+        RunProgram(dir, "nota.ave segreto", answerMessages:=True)
+        Assert.Equal("riga" & vbLf, File.ReadAllText(Path.Combine(dir, "NOTA.AVE.TXT")))
     End Sub
 
     <Fact>

@@ -36,7 +36,7 @@ namespace Logn.Tests
             {
                 Assert.Equal(log2File.LOG_OK, log.logInit("t"));
                 log.Append(499, 0, "a", "b", 0, "", "skipped");
-                log.Append(500, 0, "a", "b", 0, "", "second");
+                log.Append(500, 0, "a", "b", 0, "", "città");
                 log.Close();
             }
             finally
@@ -44,7 +44,7 @@ namespace Logn.Tests
                 Registry.CurrentUser.DeleteSubKeyTree(@"Software\Braranex\Aves\Sql");
             }
             Assert.Equal(new[] { Header, "9999;DEBUG;logInit;0;;checkPoint" }, File.ReadAllLines(Path.Combine(dir, "t.csv-1.csv")));
-            Assert.Equal(new[] { Header, "500;a;b;0;;second" }, File.ReadAllLines(Path.Combine(dir, "t.csv")));
+            Assert.Equal(new[] { Header, "500;a;b;0;;città" }, File.ReadAllLines(Path.Combine(dir, "t.csv")));
         }
 
         [Fact]
@@ -107,19 +107,22 @@ namespace Logn.Tests
         }
 
         [Fact]
-        public void Open_WithDeleteOldLogs_RemovesOnlyFilesPastKeepDays()
+        public void Open_WithDeleteOldLogs_RemovesOnlyItsLogsPastKeepDays()
         {
             string dir = NewFolder();
-            string old = Path.Combine(dir, "old.csv"), recent = Path.Combine(dir, "recent.csv");
+            string old = Path.Combine(dir, "t_20200101.csv"), recent = Path.Combine(dir, "t_20200103.csv"), other = Path.Combine(dir, "dati.csv");
             File.WriteAllText(old, "");
             File.WriteAllText(recent, "");
+            File.WriteAllText(other, "");
             File.SetLastWriteTime(old, DateTime.Now.AddDays(-22));
             File.SetLastWriteTime(recent, DateTime.Now.AddDays(-20));
+            File.SetLastWriteTime(other, DateTime.Now.AddDays(-22));
             log2File log = new log2File();
             log.Open(dir, "t", 0, log2File.LOGCFG_LOG_ENABLED | log2File.LOGCFG_DELETE_OLD_LOGS, 21, 1000, ';');
             log.Close();
             Assert.False(File.Exists(old));
             Assert.True(File.Exists(recent));
+            Assert.True(File.Exists(other));
         }
 
         [Fact]

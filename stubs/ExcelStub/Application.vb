@@ -1,7 +1,8 @@
 ' Stand-in for Excel's automation object, which can't be had here. CreateObject("Excel.Application")
 ' finds it by its ProgId when its dll lies beside the program's exe. It holds only what importaXLS
 ' calls: Workbooks.Open reads a CSV (';' or ',' between cells), ActiveWorkbook is the workbook
-' last opened, SaveAs(path, 20) writes its rows with a tab between cells, Close drops it.
+' last opened, SaveAs(path, 20) writes its rows with a tab between cells, Close drops it, Quit lets
+' go of the workbook.
 
 <Runtime.InteropServices.ProgId("Excel.Application")>
 Public Class Application
@@ -11,6 +12,10 @@ Public Class Application
 
     Public Sub New()
         Workbooks = New Workbooks(Me)
+    End Sub
+
+    Public Sub Quit()
+        ActiveWorkbook = Nothing
     End Sub
 
 End Class

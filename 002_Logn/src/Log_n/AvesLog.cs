@@ -105,6 +105,10 @@ namespace Log_n
             }
             catch
             {
+                if (sqlKey != null)
+                {
+                    sqlKey.Close();
+                }
                 return LOG_OPEN_ERROR;
             }
 

@@ -77,7 +77,7 @@ namespace Log_n
             {
                 frq = 1000 / frq;
                 pResolutionM = (int)(frq & 0xffffffff);
-                pResolutionE = 0;
+                pResolutionE = -3;
             }
             return QPT_OK;
         }

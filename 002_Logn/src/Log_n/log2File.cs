@@ -522,10 +522,9 @@ namespace Log_n
                 }
             }
 
-            // strValue is not cleaned, so a separator or newline inside it ends up in the CSV as
-            // is.
             _removeSeparator(ref argumentDescr);
             _removeSeparator(ref codeLocationDescr);
+            _removeSeparator(ref strValue);
             _removeSeparator(ref msg);
 
             try
@@ -589,8 +588,8 @@ namespace Log_n
         }
 
         /// <summary>
-        /// Shown as about 10 bytes per group; each character is parsed with Convert.ToInt32, so
-        /// pBuffer must hold digits. len comes from strValue, not pBuffer.
+        /// Shown as about 10 bytes per group; each character is shown by its code. len comes from
+        /// strValue, not pBuffer.
         /// </summary>
         private Int32 Dump(uint level, Int32 performanceCounter, string argumentDescr, string codeLocationDescr, Int32 value, string strValue, string pBuffer)
         {
@@ -622,7 +621,7 @@ namespace Log_n
                 {
                     msg2 += String.Format("[da {0} a {1}]=", j + 1, j + 10);
                 }
-                c = Convert.ToInt32(pBuffer.Substring(j, 1));
+                c = pBuffer[j];
                 String msg3;
                 if (c > 32 && c < 0x7f)
                 {
@@ -667,9 +666,9 @@ namespace Log_n
         }
 
         /// <summary>
-        /// Deletes every file in the log folder older than the cutoff, whatever its name or
-        /// extension. Example: keep 21 days means files last written before now-21 days are
-        /// removed.
+        /// Deletes the log files in the log folder (its name followed by anything, its extension)
+        /// older than the cutoff. Example: keep 21 days means files last written before now-21
+        /// days are removed.
         /// </summary>
         Int32 deleteOldLogs(String logFilename, Int32 ndaysToKeep)
         {
@@ -684,7 +683,7 @@ namespace Log_n
                 return LOG_OK;
             }
 
-            FileInfo[] logFiles = di.GetFiles();
+            FileInfo[] logFiles = di.GetFiles(Path.GetFileNameWithoutExtension(logFilename) + "*" + Path.GetExtension(logFilename));
             foreach (FileInfo file in logFiles)
             {
                 DateTime lastWriteTime = File.GetLastWriteTime(file.FullName);
@@ -720,9 +719,8 @@ namespace Log_n
                     renameOk = false;
                 }
 
-                // The reopened writer uses Encoding.GetEncoding(0), the system default code page,
-                // not the UTF-8 used by Open.
-                m_fh = new StreamWriter(m_fName, true, Encoding.GetEncoding(0));
+                // The reopened writer uses code page 65001 (UTF-8), as Open does.
+                m_fh = new StreamWriter(m_fName, true, Encoding.GetEncoding(65001));
 
                 if (renameOk)
                 {
