@@ -32,8 +32,8 @@ namespace Log_n
             logCfg.SetDefault();
 
             /* Read cfg from the current user's registry */
-            RegistryKey locainMachine = Registry.CurrentUser;
-            RegistryKey sqlKey = locainMachine.OpenSubKey(@"Software\Braranex\Aves\Sql", true);
+            RegistryKey currentUser = Registry.CurrentUser;
+            RegistryKey sqlKey = currentUser.OpenSubKey(@"Software\Braranex\Aves\Sql", true);
             object valueReg;
 
             if (sqlKey != null)
