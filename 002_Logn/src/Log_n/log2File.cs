@@ -242,14 +242,14 @@ namespace Log_n
 
                 if ((m_flags & LOGCFG_APPEND_SAME_FILE) == 0)
                 {
-                    // If the name exists, tries suffixes 'A' to 'Z' (0x40 + 1..26). The loop does
+                    // If the name exists, tries suffixes 'A' to 'Z' ('@' + 1..26). The loop does
                     // not stop once a free name is found, so every later pass checks the name just
                     // picked and moves on if that one also exists.
-                    for (int j = 1, i = 26; j <= i; j++)
+                    for (int j = 1; j <= 26; j++)
                     {
                         if (File.Exists(finalName))
                         {
-                            finalName = dirName + "\\" + nFilename + (char)(LOGCFG_AUTO_OFF + j) + extChars;
+                            finalName = dirName + "\\" + nFilename + (char)('@' + j) + extChars;
                         }
                     }
                 }
