@@ -81,8 +81,7 @@ namespace Log_n
             // Both profiler and global counter start from zero here, so the global counter column
             // measures time since this object was built.
             cnt = new counter_c();
-            int res1, res2, res3;
-            cnt.initCounters(out res1, out res2, out res3);
+            cnt.initCounters(out _, out _, out _);
         }
 
         public void Dispose()
@@ -582,9 +581,7 @@ namespace Log_n
             // string.Format.
             StringBuilder sb = new StringBuilder(string.Format(msgFormatter, vl));
 
-            writeEnabledRes = _Append(level, performanceCounter, argumentDescr, codeLocationDescr, value, strValue, sb);
-
-            return writeEnabledRes;
+            return _Append(level, performanceCounter, argumentDescr, codeLocationDescr, value, strValue, sb);
         }
 
         /// <summary>
