@@ -163,12 +163,12 @@ namespace Log_n
 
             QueryPerformanceFrequency(out frq);
 
-            long tmp, tmp2, hours, mins, secs, ms;
+            long tmp, tmp2, hours, mins, secs, microsecs;
 
             tmp = counterValue;
             tmp2 = tmp % frq;
-            ms = tmp2 * 1000000 / frq;
-            pMicrosec = (int)(ms & 0xffffffff);
+            microsecs = tmp2 * 1000000 / frq;
+            pMicrosec = (int)(microsecs & 0xffffffff);
             tmp = tmp / frq;
             hours = tmp / 3600;
             pHours = (int)(hours & 0xffffffff);
