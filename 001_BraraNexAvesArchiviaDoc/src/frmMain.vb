@@ -36,8 +36,8 @@ Public Class frmMain
         Dim flagImporta As Boolean = False
         Dim contenuto As String = ""
 
-        Dim flagGestisciClipboard As Integer
-        Dim flagTesto As Integer
+        Dim tentativiClipboard As Integer
+        Dim flagFile As Integer
         Dim flagImmagine As Integer
         Dim righePre As Integer
         linea = ""
@@ -159,17 +159,17 @@ Public Class frmMain
                 If nomeDirDest = "" Or nomeFile = "" Then End
 
                 linea = ""
-                If flagLocale Then flagGestisciClipboard = 60000 Else flagGestisciClipboard = 1
+                If flagLocale Then tentativiClipboard = 60000 Else tentativiClipboard = 1
 
                 If Not flagAuto Then
 
-                    For intIndex = 1 To flagGestisciClipboard
+                    For intIndex = 1 To tentativiClipboard
 
                         Try
                             risposta = clipManager.GetClipboard
                             If risposta = 1 Then
                                 'file !!
-                                flagTesto = 1
+                                flagFile = 1
                                 System.Threading.Thread.Sleep(200)
                                 Application.DoEvents()
                                 Exit For
@@ -177,7 +177,7 @@ Public Class frmMain
                         Catch ex As Exception
                             Log.Append(900, 0, "frmMain.vb", "frmMain_Load()", 0, "", "Lettura Clipboard, errore: " & ex.Message)
                             risposta = 0
-                            flagTesto = 0
+                            flagFile = 0
                         End Try
                         If risposta = 0 Then
                             '' se è un contenuto testuale:
@@ -201,12 +201,12 @@ Public Class frmMain
                             End If
 
                             If Clipboard.ContainsImage() Then
-                                Dim igm As System.Drawing.Image
-                                igm = Clipboard.GetImage()
+                                Dim img As System.Drawing.Image
+                                img = Clipboard.GetImage()
                                 If IO.File.Exists(DG_GetTempPath() & nomeFile & ".BMP") Then
                                     IO.File.Delete(DG_GetTempPath() & nomeFile & ".BMP")
                                 End If
-                                igm.Save(DG_GetTempPath() + nomeFile + ".BMP", System.Drawing.Imaging.ImageFormat.Bmp)
+                                img.Save(DG_GetTempPath() + nomeFile + ".BMP", System.Drawing.Imaging.ImageFormat.Bmp)
                                 flagImmagine = 1
                                 destFile = DG_GetTempPath() + nomeFile + ".BMP"
                                 Exit For
@@ -242,7 +242,7 @@ Public Class frmMain
                     End Try
 
                     linea = "Documento archiviato:" & Chr(13) & Chr(10)
-                    If flagTesto > 0 Then
+                    If flagFile > 0 Then
                         linea = linea & "FILE: " & originalFileName
                     End If
                     If flagImmagine > 0 Then
@@ -291,8 +291,8 @@ Public Class frmMain
 
     Private Sub CopiaFile(ByVal NameFileToRead As String)
         ' copia SOLO il file specificato nel file conf
-        Dim flagGestisciClipboard As Integer
-        Dim flagTesto As Integer
+        Dim risposta As Integer
+        Dim flagFile As Integer
         Dim linea As String = ""
 
         Dim stream As IO.StreamReader = New IO.StreamReader(NameFileToRead)
@@ -316,10 +316,10 @@ Public Class frmMain
         End If
 
         Try
-            flagGestisciClipboard = Me.clipManager.GetClipboard
-            If flagGestisciClipboard = 1 Then
+            risposta = Me.clipManager.GetClipboard
+            If risposta = 1 Then
                 'file !!
-                flagTesto = 1
+                flagFile = 1
                 System.Threading.Thread.Sleep(200)
                 Application.DoEvents()
             End If
