@@ -253,7 +253,7 @@ Public Class frmMain
                     End If
                     linea = linea & Chr(13) & Chr(10) & "in " & nomeDirDest
                     If Not flagAuto Then
-                        linea = MessageBox.Show(linea, m_titoloFinestre, MessageBoxButtons.OK, MessageBoxIcon.Information)
+                        MessageBox.Show(linea, m_titoloFinestre, MessageBoxButtons.OK, MessageBoxIcon.Information)
                     End If
 
                     ClipboardError.Clear()
