@@ -32,8 +32,7 @@ namespace Log_n
             logCfg.SetDefault();
 
             /* Read cfg from the current user's registry */
-            RegistryKey currentUser = Registry.CurrentUser;
-            RegistryKey sqlKey = currentUser.OpenSubKey(@"Software\Braranex\Aves\Sql", true);
+            RegistryKey sqlKey = Registry.CurrentUser.OpenSubKey(@"Software\Braranex\Aves\Sql", true);
             object valueReg;
 
             if (sqlKey != null)
